@@ -25,12 +25,12 @@ Public Class Serializar
 
             ' FileMode.Create replaces any previous file, and the c:\dados folder must already
             ' exist.
-            Dim _stream As Stream = New FileStream("c:\dados\AlunosXML.xml", FileMode.Create, FileAccess.Write, FileShare.None)
+            Using _stream As Stream = New FileStream("c:\dados\AlunosXML.xml", FileMode.Create, FileAccess.Write, FileShare.None)
 
-            _serialize.Serialize(_stream, _alunos)
+                _serialize.Serialize(_stream, _alunos)
 
-            _serialize = Nothing
-            _stream.Close()
+                _serialize = Nothing
+            End Using
 
             Return True
         Catch ex As Exception
