@@ -43,8 +43,7 @@ Public Class Serializar
             ' Reads only text in the shape SerializacaoXML writes for List(Of Aluno).
             Dim _serialize As New XmlSerializer(GetType(List(Of Aluno)))
             Dim _str As TextReader = New StringReader(data)
-            Dim _deserializeObj As Object = _serialize.Deserialize(_str)
-            Return CType(_deserializeObj, List(Of Aluno))
+            Return CType(_serialize.Deserialize(_str), List(Of Aluno))
         Catch ex As Exception
             Throw ex
         End Try
@@ -78,8 +77,7 @@ Public Class Serializar
                     ' The binder is set before Deserialize so every type named in the stream goes
                     ' through BindToType.
                     _bnF.Binder = New AlunoBinder()
-                    Dim _lst As List(Of Aluno) = CType(_bnF.Deserialize(_Stream), List(Of Aluno))
-                    Return _lst
+                    Return CType(_bnF.Deserialize(_Stream), List(Of Aluno))
                 End Using
             Else
                 Throw New Exception("O local do arquivo informado não existe.")
